@@ -33,23 +33,25 @@ intptr_t CreateFileA(const char *name, uint32_t access, int share, void *securit
     return fd < 0 ? INVALID_HANDLE_VALUE : fd;
 }
 
-/* TRUE only when all the bytes asked for moved. */
-int ReadFile(intptr_t handle, unsigned char *buffer, int count, int *done, void *overlapped)
+/* Moves count bytes between the drive and buffer; TRUE only when all of them moved. */
+static int Transfer(intptr_t handle, unsigned char *buffer, int count, int *done, int writing)
 {
     ssize_t n = 1;
     for (*done = 0; *done < count && n > 0; *done += n)
-        if ((n = read((int)handle, buffer + *done, count - *done)) < 0)
+        if ((n = writing ? write((int)handle, buffer + *done, count - *done)
+                         : read((int)handle, buffer + *done, count - *done)) < 0)
             n = 0;
     return *done == count;
 }
 
-int WriteFile(intptr_t handle, const unsigned char *buffer, int count, int *done, void *overlapped)
+int ReadFile(intptr_t handle, unsigned char *buffer, int count, int *done, void *overlapped)
 {
-    ssize_t n = 1;
-    for (*done = 0; *done < count && n > 0; *done += n)
-        if ((n = write((int)handle, buffer + *done, count - *done)) < 0)
-            n = 0;
-    return *done == count;
+    return Transfer(handle, buffer, count, done, 0);
+}
+
+int WriteFile(intptr_t handle, unsigned char *buffer, int count, int *done, void *overlapped)
+{
+    return Transfer(handle, buffer, count, done, 1);
 }
 
 long CloseHandle(intptr_t handle)
