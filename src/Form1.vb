@@ -82,6 +82,12 @@ Public Class Form1
         End With
         Dim sImgFile As String = OpenFileDialog1.FileName
         If sImgFile = "" Then Exit Sub
+        Dim fsImage As System.IO.FileStream
+        Try
+            fsImage = New System.IO.FileStream(sImgFile, FileMode.Open)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical) : Exit Sub
+        End Try
         ' Disabled during the copy because DoEvents in the loop would otherwise let a second click
         ' start another transfer.
         btnCreate.Enabled = False
@@ -91,7 +97,6 @@ Public Class Form1
         ' The \\.\ prefix opens the drive as a raw device instead of a file system path.
         Dim sDrive As String = "\\.\" & cboFloppy.Text
         Dim hDrive As IntPtr = CreateFile(sDrive, GENERIC_WRITE, FILE_SHARE_WRITE, IntPtr.Zero, OPEN_EXISTING, FILE_FLAG_NO_BUFFERING Or FILE_ATTRIBUTE_NORMAL, 0)
-        Dim fsImage As New System.IO.FileStream(sImgFile, FileMode.Open)
         With ProgressBar1
             .Minimum = 0
             ' Matches the 80 loop iterations, so each chunk advances the bar by one.
@@ -101,8 +106,8 @@ Public Class Form1
         Dim i As Integer = 1
         Dim nBytes As Integer
         For i = 1 To 80
-            fsImage.Read(bAry, 0, 18432)
-            Dim nResult As Integer = WriteFile(hDrive, bAry, 18432, nBytes, IntPtr.Zero)
+            Dim nRead As Integer = fsImage.Read(bAry, 0, 18432)
+            Dim nResult As Integer = WriteFile(hDrive, bAry, nRead, nBytes, IntPtr.Zero)
             ' On a failed write the loop stops, and the chunks already written stay on the disk.
             If nResult = 1 Then ProgressBar1.Value = i Else MsgBox("Bad Disk or No Disk in Drive.", MsgBoxStyle.Critical) : Exit For
             ' Lets the form repaint the progress bar between chunks.
@@ -126,12 +131,17 @@ Public Class Form1
         End With
         Dim sImgFile As String = SaveFileDialog1.FileName
         If sImgFile = "" Then Exit Sub
+        ' FileMode.Create overwrites an existing file of that name.
+        Dim fsImage As System.IO.FileStream
+        Try
+            fsImage = New System.IO.FileStream(sImgFile, FileMode.Create)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical) : Exit Sub
+        End Try
         btnCreate.Enabled = False
         Dim bAry(18432) As Byte
         Dim sDrive As String = "\\.\" & cboFloppy.Text
         Dim hDrive As IntPtr = CreateFile(sDrive, GENERIC_READ, FILE_SHARE_READ, IntPtr.Zero, OPEN_EXISTING, FILE_FLAG_NO_BUFFERING Or FILE_ATTRIBUTE_NORMAL, 0)
-        ' FileMode.Create overwrites an existing file of that name.
-        Dim fsImage As New System.IO.FileStream(sImgFile, FileMode.Create)
         With ProgressBar1
             .Minimum = 0
             .Maximum = 80
